@@ -1,0 +1,69 @@
+''' <summary>The plug-in as the host loads and runs it: toolbar buttons, logoff and the licence gate.</summary>
+<Collection("Host")>
+Public Class PluginTests
+    Private Shared ReadOnly UsToolbars As String() = {"Contact Detail Toolbar", "Company Detail Toolbar", "Group Detail Toolbar"}
+
+    Sub New()
+        HostSession.ResetIni()
+    End Sub
+
+    Private Shared Function Start(ByVal Language As String, ByVal Version As String, ByVal Toolbars As String()) As HostSession
+        Dim S As New HostSession
+        S.Data.SetAttributeValue("language", Language)
+        S.Data.SetAttributeValue("productVersion", Version)
+        If Toolbars IsNot Nothing Then
+            For Each T In S.Data.Elements("toolbar").Zip(Toolbars, Function(E, Name) New With {E, Name})
+                T.E.Value = T.Name
+            Next
+        End If
+        Return S.Start()
+    End Function
+
+    <Theory>
+    <InlineData("DE", "11.0.1", "Kontaktdetail-Symb.")>
+    <InlineData("DE", "10.2", "Symboll. Kontaktdetail")>
+    <InlineData("US", "11.0.1", Nothing)>
+    Public Sub ButtonsAppearOnTheToolbarsOfTheHostsLanguageAndVersion(ByVal Language As String, ByVal Version As String, ByVal ContactToolbar As String)
+        Dim Toolbars = If(Language = "US", UsToolbars, {ContactToolbar, "Firmendetails - Symbolleiste", "Gruppendetail Symbolleiste"})
+        Dim S = Start(Language, Version, Toolbars)
+        For Each Kind In {"contact", "company", "group"}
+            Dim Control = S.Toolbar(Kind).ControlCollection(Char.ToUpper(Kind(0)) & Kind.Substring(1) & "ActPhoneEdit")
+            Assert.NotNull(Control)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub EachButtonOpensTheDialogOnTheCurrentRecordOfItsKind()
+        Dim S = New HostSession().Start()
+        For Each Pair In {({"contact", "Anna Berger", "(01) 5551234"}), ({"company", "Muster GmbH", "(089) 4455660"}), ({"group", "Vertrieb Süd", "044 2223344"})}
+            S.Show(Pair(1))
+            S.WithDialog(Pair(0), Sub(D)
+                                      Assert.Equal(Pair(2), D.Column(4)(0))
+                                      D.Click("cmdClose")
+                                  End Sub)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub LogoffRemovesTheButtons()
+        Dim S = New HostSession().Start()
+        S.App.Logoff()
+        For Each Kind In {"contact", "company", "group"}
+            Assert.Equal(1, S.Toolbar(Kind).ToolStrip.Items.Count)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub ADemoOlderThanTwentyMinutesShowsItsMessageAndOpensNoDialog()
+        Dim S = New HostSession().Start()
+        Dim AM = CType(GetType(ActPhoneEditPlus.Plugin).GetField("_AM", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(S.Plugin), ActPhoneEditPlus.ActManager)
+        AM.StartDate = Now.AddMinutes(-21)
+        Dim Opened As New List(Of String)
+        Assert.True(HostSession.WithModal(Sub() S.ClickButton("contact"), Sub(F)
+                                                                               Opened.Add(HostSession.MessageText(F))
+                                                                               F.Close()
+                                                                           End Sub))
+        Assert.Equal({"Demo Version läuft nur 20 min. einer Act Sitzung."}, Opened)
+        Assert.False(Application.OpenForms.OfType(Of ActPhoneEditPlus.formMain).Any())
+    End Sub
+End Class
