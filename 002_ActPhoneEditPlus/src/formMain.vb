@@ -148,7 +148,7 @@ Public Class formMain
         DT.Columns.Add("CountryName", GetType(String))
         DT.Columns.Add("CountryCode", GetType(Short))
         DT.Columns.Add("PhoneNumber", GetType(String))
-        DT.Columns.Add("Order", GetType(String))
+        DT.Columns.Add("Order", GetType(Integer))
 
         Dim PhoneNumberDesc As Act.Framework.Phones.PhoneNumberFieldDescriptor
         Dim PhoneNumber As PhoneNumber
@@ -190,7 +190,7 @@ Public Class formMain
 
         ElseIf Not Company Is Nothing Then
             For Each F As Act.Framework.Companies.CompanyFieldDescriptor In AM.AppFramework.Companies.GetCompanyFieldDescriptors
-                If F.ACTFieldType = Act.Framework.Database.FieldDataType.Phone Then
+                If F.ACTFieldType = Act.Framework.Database.FieldDataType.Phone And AM.Config.HideCompany.IndexOf(F.Name) = -1 Then
                     PhoneNumberDesc = AM.AppFramework.PhoneManager.GetPhoneNumberFieldDescriptor(F.Name)
 
                     PhoneNumber = PhoneNumberDesc.GetValue(Company)
@@ -218,7 +218,7 @@ Public Class formMain
 
         Else
             For Each F As Act.Framework.Groups.GroupFieldDescriptor In AM.AppFramework.Groups.GetGroupFieldDescriptors
-                If F.ACTFieldType = Act.Framework.Database.FieldDataType.Phone Then
+                If F.ACTFieldType = Act.Framework.Database.FieldDataType.Phone And AM.Config.HideGroup.IndexOf(F.Name) = -1 Then
                     PhoneNumberDesc = AM.AppFramework.PhoneManager.GetPhoneNumberFieldDescriptor(F.Name)
 
                     PhoneNumber = PhoneNumberDesc.GetValue(Group)
