@@ -18,6 +18,17 @@ Public Class HostSession
         File.Delete(IniFile)
     End Sub
 
+    ''' <summary>Sets the host's language and version; a US host has the US toolbar names.</summary>
+    Public Function SetHost(ByVal Language As String, ByVal Version As String, Optional ByVal ContactToolbar As String = Nothing) As HostSession
+        Data.SetAttributeValue("language", Language)
+        Data.SetAttributeValue("productVersion", Version)
+        Dim Names = If(Language = "US", {"Contact Detail Toolbar", "Company Detail Toolbar", "Group Detail Toolbar"}, {If(ContactToolbar, "Kontaktdetail-Symb."), "Firmendetails - Symbolleiste", "Gruppendetail Symbolleiste"})
+        For I = 0 To 2
+            Data.Elements("toolbar")(I).Value = Names(I)
+        Next
+        Return Me
+    End Function
+
     ''' <summary>Fills the host from the data, loads the plug-in, logs on and shows the first contact.</summary>
     Public Function Start() As HostSession
         App = ExampleHost.Host.Start(Data)

@@ -1,31 +1,16 @@
 ''' <summary>The plug-in as the host loads and runs it: toolbar buttons, logoff and the licence gate.</summary>
 <Collection("Host")>
 Public Class PluginTests
-    Private Shared ReadOnly UsToolbars As String() = {"Contact Detail Toolbar", "Company Detail Toolbar", "Group Detail Toolbar"}
-
     Sub New()
         HostSession.ResetIni()
     End Sub
-
-    Private Shared Function Start(ByVal Language As String, ByVal Version As String, ByVal Toolbars As String()) As HostSession
-        Dim S As New HostSession
-        S.Data.SetAttributeValue("language", Language)
-        S.Data.SetAttributeValue("productVersion", Version)
-        If Toolbars IsNot Nothing Then
-            For Each T In S.Data.Elements("toolbar").Zip(Toolbars, Function(E, Name) New With {E, Name})
-                T.E.Value = T.Name
-            Next
-        End If
-        Return S.Start()
-    End Function
 
     <Theory>
     <InlineData("DE", "11.0.1", "Kontaktdetail-Symb.")>
     <InlineData("DE", "10.2", "Symboll. Kontaktdetail")>
     <InlineData("US", "11.0.1", Nothing)>
     Public Sub ButtonsAppearOnTheToolbarsOfTheHostsLanguageAndVersion(ByVal Language As String, ByVal Version As String, ByVal ContactToolbar As String)
-        Dim Toolbars = If(Language = "US", UsToolbars, {ContactToolbar, "Firmendetails - Symbolleiste", "Gruppendetail Symbolleiste"})
-        Dim S = Start(Language, Version, Toolbars)
+        Dim S = New HostSession().SetHost(Language, Version, ContactToolbar).Start()
         For Each Kind In {"contact", "company", "group"}
             Dim Control = S.Toolbar(Kind).ControlCollection(Char.ToUpper(Kind(0)) & Kind.Substring(1) & "ActPhoneEdit")
             Assert.NotNull(Control)
