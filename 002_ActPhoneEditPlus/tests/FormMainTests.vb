@@ -183,15 +183,17 @@ Public Class FormMainTests
     End Sub
 
     <Fact>
-    Public Sub ABusyNumberShowsBusyAndTheDialogStays()
+    Public Sub ABusyNumberShowsBusyHangsUpAndTheDialogStays()
         Anna().WithDialog("contact", Sub(D)
                                          D.Lines.SelectedIndex = 0
+                                         Dim Tapi = CType(D.Form.GetType().GetField("_oTapi", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(D.Form), pelraRel.TAPI)
                                          Dim Messages As New List(Of String)
+                                         AddHandler Tapi.HangingUp, Sub(Line, Dialled, [Error]) Messages.Add("hung up " & Dialled)
                                          HostSession.WithModal(Sub() D.ClickNumberButton("Mobile"), Sub(F)
                                                                                                          Messages.Add(HostSession.MessageText(F))
                                                                                                          F.Close()
                                                                                                      End Sub)
-                                         Assert.Equal({"Leitung besetzt."}, Messages)
+                                         Assert.Equal({"Leitung besetzt.", "hung up 001709876543"}, Messages)
                                          Assert.True(D.Form.Visible)
                                          D.Click("cmdClose")
                                      End Sub)

@@ -14,8 +14,21 @@ namespace Janus.Windows.EditControls
     public class UIButton : Button
     {
         private readonly ToolTip toolTip = new ToolTip();
+        private Size imageSize;
 
-        public Size ImageSize { get; set; }
+        /// <summary>The size at which the button's image is shown.</summary>
+        public Size ImageSize
+        {
+            get { return imageSize; }
+            set
+            {
+                imageSize = value;
+                if (Image != null)
+                {
+                    Image = new Bitmap(Image, value);
+                }
+            }
+        }
 
         public string ToolTipText
         {
