@@ -38,6 +38,11 @@ Public Class HostSession
         Return Me
     End Function
 
+    ''' <summary>The plug-in's own ActManager.</summary>
+    Public Function Manager() As ActPhoneEditPlus.ActManager
+        Return CType(GetType(ActPhoneEditPlus.Plugin).GetField("_AM", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Plugin), ActPhoneEditPlus.ActManager)
+    End Function
+
     Public Function Record(ByVal Name As String) As Act.Framework.Record
         Dim F = App.ActFramework
         Return F.Contacts.Records.Cast(Of Act.Framework.Record).Concat(F.Companies.Records).Concat(F.Groups.Records).First(Function(R) R.Name = Name)

@@ -41,8 +41,7 @@ Public Class PluginTests
     <Fact>
     Public Sub ADemoOlderThanTwentyMinutesShowsItsMessageAndOpensNoDialog()
         Dim S = New HostSession().Start()
-        Dim AM = CType(GetType(ActPhoneEditPlus.Plugin).GetField("_AM", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(S.Plugin), ActPhoneEditPlus.ActManager)
-        AM.StartDate = Now.AddMinutes(-21)
+        S.Manager().StartDate = Now.AddMinutes(-21)
         Dim Opened As New List(Of String)
         Assert.True(HostSession.WithModal(Sub() S.ClickButton("contact"), Sub(F)
                                                                                Opened.Add(HostSession.MessageText(F))
