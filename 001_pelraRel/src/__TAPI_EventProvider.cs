@@ -136,7 +136,7 @@ namespace pelraRel
             Monitor.Enter(this);
             try
             {
-                int count = this.m_aEventSinkHelpers.Count;
+                int count = this.m_aEventSinkHelpers == null ? 0 : this.m_aEventSinkHelpers.Count;
                 for (int i = 0; i < count; i++)
                 {
                     __TAPI_SinkHelper helper = (__TAPI_SinkHelper) this.m_aEventSinkHelpers[i];
@@ -187,7 +187,7 @@ namespace pelraRel
             Monitor.Enter(this);
             try
             {
-                int count = this.m_aEventSinkHelpers.Count;
+                int count = this.m_aEventSinkHelpers == null ? 0 : this.m_aEventSinkHelpers.Count;
                 for (int i = 0; i < count; i++)
                 {
                     __TAPI_SinkHelper helper = (__TAPI_SinkHelper) this.m_aEventSinkHelpers[i];
@@ -238,7 +238,7 @@ namespace pelraRel
             Monitor.Enter(this);
             try
             {
-                int count = this.m_aEventSinkHelpers.Count;
+                int count = this.m_aEventSinkHelpers == null ? 0 : this.m_aEventSinkHelpers.Count;
                 for (int i = 0; i < count; i++)
                 {
                     __TAPI_SinkHelper helper = (__TAPI_SinkHelper) this.m_aEventSinkHelpers[i];
@@ -289,7 +289,7 @@ namespace pelraRel
             Monitor.Enter(this);
             try
             {
-                int count = this.m_aEventSinkHelpers.Count;
+                int count = this.m_aEventSinkHelpers == null ? 0 : this.m_aEventSinkHelpers.Count;
                 for (int i = 0; i < count; i++)
                 {
                     __TAPI_SinkHelper helper = (__TAPI_SinkHelper) this.m_aEventSinkHelpers[i];
@@ -340,7 +340,7 @@ namespace pelraRel
             Monitor.Enter(this);
             try
             {
-                int count = this.m_aEventSinkHelpers.Count;
+                int count = this.m_aEventSinkHelpers == null ? 0 : this.m_aEventSinkHelpers.Count;
                 for (int i = 0; i < count; i++)
                 {
                     __TAPI_SinkHelper helper = (__TAPI_SinkHelper) this.m_aEventSinkHelpers[i];
@@ -391,7 +391,7 @@ namespace pelraRel
             Monitor.Enter(this);
             try
             {
-                int count = this.m_aEventSinkHelpers.Count;
+                int count = this.m_aEventSinkHelpers == null ? 0 : this.m_aEventSinkHelpers.Count;
                 for (int i = 0; i < count; i++)
                 {
                     __TAPI_SinkHelper helper = (__TAPI_SinkHelper) this.m_aEventSinkHelpers[i];
@@ -442,7 +442,7 @@ namespace pelraRel
             Monitor.Enter(this);
             try
             {
-                int count = this.m_aEventSinkHelpers.Count;
+                int count = this.m_aEventSinkHelpers == null ? 0 : this.m_aEventSinkHelpers.Count;
                 for (int i = 0; i < count; i++)
                 {
                     __TAPI_SinkHelper helper = (__TAPI_SinkHelper) this.m_aEventSinkHelpers[i];
