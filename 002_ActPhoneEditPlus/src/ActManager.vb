@@ -476,6 +476,7 @@ Public Class ActManager
     ''' </summary>
     Public Function GetTab(ByVal TabCaption As String) As TabPage
         Dim T As TabControl = GetTabControl()
+        If T Is Nothing Then : Return Nothing : End If
         For Each Tab As TabPage In T.TabPages
             If Tab.Text = TabCaption Then
                 Return Tab
@@ -485,6 +486,7 @@ Public Class ActManager
     End Function
     Public Function GetTabWithTag(ByVal TagString As String) As TabPage
         Dim T As TabControl = GetTabControl()
+        If T Is Nothing Then : Return Nothing : End If
         For Each Tab As TabPage In T.TabPages
             ' CStr turns a Nothing tag into "", so an empty TagString matches an untagged page.
             If CStr(Tab.Tag) = TagString Then
@@ -503,6 +505,7 @@ Public Class ActManager
     Public Function AddUITab(ByVal TabCaption As String) As TabPage
         Dim T As New TabPage(TabCaption)
         Dim TC As TabControl = GetTabControl()
+        If TC Is Nothing Then : Return Nothing : End If
         TC.TabPages.Add(T)
         Return T
     End Function

@@ -87,7 +87,7 @@ Public Class ActManagerTests
     End Sub
 
     <Fact>
-    Public Sub TabsOfTheCurrentViewAreFoundByCaptionOrTag()
+    Public Sub TabsOfTheCurrentViewAreFoundByCaptionOrTagAndAViewWithoutTabsHasNone()
         Dim Tab = AM.AddUITab("Notizen")
         Tab.Tag = "notes"
         Assert.Same(Tab, AM.GetTab("Notizen"))
@@ -95,6 +95,9 @@ Public Class ActManagerTests
         Assert.Same(Tab, AM.GetTabWithTag("notes"))
         Assert.Same(AM.GetTab("Phones"), AM.GetTabWithTag(""))
         Assert.Equal({True, False}, {AM.TabWithTagExists("notes"), AM.TabWithTagExists("other")})
+        S.App.CurrentView.Controls.RemoveByKey("PanelTabs")
+        Assert.Equal({Nothing, Nothing, Nothing}, {AM.GetTab("Phones"), AM.GetTabWithTag(""), AM.AddUITab("Notizen")})
+        Assert.False(AM.TabWithTagExists("notes"))
     End Sub
 
     <Fact>
