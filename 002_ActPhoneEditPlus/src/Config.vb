@@ -36,40 +36,45 @@ Public Class Config
         LineName = INIRead("Config", "LineName", "")
 
         Dim ContactOrderString As String = INIRead("Config", "ContactOrder", "")
-        ' Splitting an empty string yields one empty entry, and the trailing ";" written by
-        ' WriteConfig adds an empty last entry. Entries are appended to whatever the lists already
-        ' hold.
-        Ini = ContactOrderString.Split(";"c)
+        ' Empty entries, such as the one after the trailing ";" written by WriteConfig, are
+        ' skipped, and each list is filled anew.
+        Ini = ContactOrderString.Split(New Char() {";"c}, StringSplitOptions.RemoveEmptyEntries)
+        ContactOrder.Clear()
         For Each Column As String In Ini
             ContactOrder.Add(Column)
         Next
 
         ContactOrderString = INIRead("Config", "CompanyOrder", "")
-        Ini = ContactOrderString.Split(";"c)
+        Ini = ContactOrderString.Split(New Char() {";"c}, StringSplitOptions.RemoveEmptyEntries)
+        CompanyOrder.Clear()
         For Each Column As String In Ini
             CompanyOrder.Add(Column)
         Next
 
         ContactOrderString = INIRead("Config", "GroupOrder", "")
-        Ini = ContactOrderString.Split(";"c)
+        Ini = ContactOrderString.Split(New Char() {";"c}, StringSplitOptions.RemoveEmptyEntries)
+        GroupOrder.Clear()
         For Each Column As String In Ini
             GroupOrder.Add(Column)
         Next
 
         ContactOrderString = INIRead("Config", "HideContact", "")
-        Ini = ContactOrderString.Split(";"c)
+        Ini = ContactOrderString.Split(New Char() {";"c}, StringSplitOptions.RemoveEmptyEntries)
+        HideContact.Clear()
         For Each Column As String In Ini
             HideContact.Add(Column)
         Next
 
         ContactOrderString = INIRead("Config", "HideCompany", "")
-        Ini = ContactOrderString.Split(";"c)
+        Ini = ContactOrderString.Split(New Char() {";"c}, StringSplitOptions.RemoveEmptyEntries)
+        HideCompany.Clear()
         For Each Column As String In Ini
             HideCompany.Add(Column)
         Next
 
         ContactOrderString = INIRead("Config", "HideGroup", "")
-        Ini = ContactOrderString.Split(";"c)
+        Ini = ContactOrderString.Split(New Char() {";"c}, StringSplitOptions.RemoveEmptyEntries)
+        HideGroup.Clear()
         For Each Column As String In Ini
             HideGroup.Add(Column)
         Next
@@ -83,8 +88,7 @@ Public Class Config
         INIWrite("Config", "LineName", LineName)
 
         List = ""
-        ' Each entry gets a trailing ";", e.g. {"Name", "Phone"} is stored as "Name;Phone;", which
-        ' reads back as three entries.
+        ' Each entry gets a trailing ";", e.g. {"Name", "Phone"} is stored as "Name;Phone;".
         For Each prop In ContactOrder
             List &= prop & ";"
         Next
