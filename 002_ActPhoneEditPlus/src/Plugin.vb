@@ -46,9 +46,11 @@ Public Class Plugin
             Else
                 MsgBox("Demo version runs only the first 20 min. of every Act session.", MsgBoxStyle.Information, "Act-Phone-Edit-Plus")
             End If
+            MyForm.Dispose()
             Exit Sub
         End If
         MyForm.ShowDialog()
+        MyForm.Dispose()
         AM.Config.WriteConfig()
     End Sub
     Public Sub CompanyButtonClick(ByVal Text As String)
@@ -70,9 +72,11 @@ Public Class Plugin
             Else
                 MsgBox("Demo version runs only the first 20 min. of every Act session.", MsgBoxStyle.Information, "Act-Phone-Edit-Plus")
             End If
+            MyForm.Dispose()
             Exit Sub
         End If
         MyForm.ShowDialog()
+        MyForm.Dispose()
         AM.Config.WriteConfig()
     End Sub
     Public Sub GroupButtonClick(ByVal Text As String)
@@ -94,9 +98,11 @@ Public Class Plugin
             Else
                 MsgBox("Demo version runs only the first 20 min. of every Act session.", MsgBoxStyle.Information, "Act-Phone-Edit-Plus")
             End If
+            MyForm.Dispose()
             Exit Sub
         End If
         MyForm.ShowDialog()
+        MyForm.Dispose()
         AM.Config.WriteConfig()
     End Sub
 
