@@ -17,29 +17,29 @@ namespace pelraRel
         public __TAPI_BusyEventHandler m_BusyDelegate;
         public int m_dwCookie;
         
-        public void HangingUp(int a, string b, int c)
+        public void HangingUp(int nLine, string sPhoneNumber, int nError)
         {
             if (this.m_HangingUpDelegate != null)
             {
-                this.m_HangingUpDelegate(a, b, c);
+                this.m_HangingUpDelegate(nLine, sPhoneNumber, nError);
                 return;
             }
         }
 
-        public void Error(Action a, int b, string c)
+        public void Error(Action nAction, int nError, string sErrorDescr)
         {
             if (this.m_ErrorDelegate != null)
             {
-                this.m_ErrorDelegate(a, b, c);
+                this.m_ErrorDelegate(nAction, nError, sErrorDescr);
                 return;
             }
         }
 
-        public void Dialing(int a, string b, int c)
+        public void Dialing(int nLine, string sPhoneNumber, int nError)
         {
             if (this.m_DialingDelegate != null)
             {
-                this.m_DialingDelegate(a, b, c);
+                this.m_DialingDelegate(nLine, sPhoneNumber, nError);
                 return;
             }
         }
@@ -102,10 +102,8 @@ namespace pelraRel
 
         private void Init()
         {
-            UCOMIConnectionPoint light_conn_pt = null;
-            Guid guid = new Guid(new byte[] { 0xf5, 0x15, 0x9e, 0xf8, 0xb9, 0x67, 0xee, 0x47, 0x9c, 0xe7, 0xc0, 0x99, 0xb2, 0xcb, 0x2c, 0xa8 });
-            this.m_ConnectionPointContainer.FindConnectionPoint(ref guid, out light_conn_pt);
-            this.m_ConnectionPoint = (UCOMIConnectionPoint) light_conn_pt;
+            Guid guid = typeof(__TAPI).GUID;
+            this.m_ConnectionPointContainer.FindConnectionPoint(ref guid, out this.m_ConnectionPoint);
             this.m_aEventSinkHelpers = new ArrayList();
         }
 
