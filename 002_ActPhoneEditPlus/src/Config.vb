@@ -35,45 +35,45 @@ Public Class Config
 
         LineName = INIRead("Config", "LineName", "")
 
-        Dim ContactOrderString As String = INIRead("Config", "ContactOrder", "")
+        Dim List As String = INIRead("Config", "ContactOrder", "")
         ' Empty entries, such as the one after the trailing ";" written by WriteConfig, are
         ' skipped, and each list is filled anew.
-        Ini = ContactOrderString.Split(New Char() {";"c}, StringSplitOptions.RemoveEmptyEntries)
+        Ini = List.Split(New Char() {";"c}, StringSplitOptions.RemoveEmptyEntries)
         ContactOrder.Clear()
         For Each Column As String In Ini
             ContactOrder.Add(Column)
         Next
 
-        ContactOrderString = INIRead("Config", "CompanyOrder", "")
-        Ini = ContactOrderString.Split(New Char() {";"c}, StringSplitOptions.RemoveEmptyEntries)
+        List = INIRead("Config", "CompanyOrder", "")
+        Ini = List.Split(New Char() {";"c}, StringSplitOptions.RemoveEmptyEntries)
         CompanyOrder.Clear()
         For Each Column As String In Ini
             CompanyOrder.Add(Column)
         Next
 
-        ContactOrderString = INIRead("Config", "GroupOrder", "")
-        Ini = ContactOrderString.Split(New Char() {";"c}, StringSplitOptions.RemoveEmptyEntries)
+        List = INIRead("Config", "GroupOrder", "")
+        Ini = List.Split(New Char() {";"c}, StringSplitOptions.RemoveEmptyEntries)
         GroupOrder.Clear()
         For Each Column As String In Ini
             GroupOrder.Add(Column)
         Next
 
-        ContactOrderString = INIRead("Config", "HideContact", "")
-        Ini = ContactOrderString.Split(New Char() {";"c}, StringSplitOptions.RemoveEmptyEntries)
+        List = INIRead("Config", "HideContact", "")
+        Ini = List.Split(New Char() {";"c}, StringSplitOptions.RemoveEmptyEntries)
         HideContact.Clear()
         For Each Column As String In Ini
             HideContact.Add(Column)
         Next
 
-        ContactOrderString = INIRead("Config", "HideCompany", "")
-        Ini = ContactOrderString.Split(New Char() {";"c}, StringSplitOptions.RemoveEmptyEntries)
+        List = INIRead("Config", "HideCompany", "")
+        Ini = List.Split(New Char() {";"c}, StringSplitOptions.RemoveEmptyEntries)
         HideCompany.Clear()
         For Each Column As String In Ini
             HideCompany.Add(Column)
         Next
 
-        ContactOrderString = INIRead("Config", "HideGroup", "")
-        Ini = ContactOrderString.Split(New Char() {";"c}, StringSplitOptions.RemoveEmptyEntries)
+        List = INIRead("Config", "HideGroup", "")
+        Ini = List.Split(New Char() {";"c}, StringSplitOptions.RemoveEmptyEntries)
         HideGroup.Clear()
         For Each Column As String In Ini
             HideGroup.Add(Column)
