@@ -267,8 +267,7 @@ Public Class ActManager
         For Each t As Act.Framework.Teams.Team In AppFramework.Teams.Teams
             If TeamName.Trim.ToLower = t.Name.Trim.ToLower Then
                 For Each u As Act.Framework.Users.User In t.Roster
-                    Dim G As Guid = u.ID
-                    If G.Equals(User.ID) Then : Return True : End If
+                    If u.ID.Equals(User.ID) Then : Return True : End If
                 Next
             End If
         Next
@@ -396,8 +395,7 @@ Public Class ActManager
     End Sub
 
     Public Function GetIconFromRessource(ByVal IconName As String) As Icon
-        Dim I As New Icon(GetFromRessource(IconName))
-        Return I
+        Return New Icon(GetFromRessource(IconName))
     End Function
 
     Public Function GetImageFromRessource(ByVal ImageName As String) As Image

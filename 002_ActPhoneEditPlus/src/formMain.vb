@@ -508,7 +508,6 @@ Public Class formMain
         Next
 
 
-        Dim M2 As New Mask
         Dim C As Act.Framework.Phones.Country
         For Each Co As Act.Framework.Phones.Country In AM.AppFramework.PhoneManager.GetAllCountries
             If Co.Name = CountryName Then
@@ -522,8 +521,7 @@ Public Class formMain
 
 
 
-        M2 = AM.AppFramework.PhoneManager.AddMask("%%%%%%%%%%%%%%%%%%%%%%%%%%%%%%%%", C, False)
-        Return M2
+        Return AM.AppFramework.PhoneManager.AddMask("%%%%%%%%%%%%%%%%%%%%%%%%%%%%%%%%", C, False)
     End Function
 
     ''' <summary>
